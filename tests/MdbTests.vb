@@ -1,0 +1,51 @@
+Imports System.IO
+Imports DbConverter
+
+Public Class MdbTests
+
+    <Fact>
+    Public Sub GameNumberComesFromTheFileName()
+        Assert.Equal("5", GetGameNo("V5DB\Swim05.mdb"))
+        Assert.Equal("12", GetGameNo("V5DB\Swim12.mdb"))
+        Assert.Equal("5", GetGameNo("V5DB\Swim5.mdb"))
+    End Sub
+
+    <Fact>
+    Public Sub ReadMdbKeepsRowsFromOneWithATrailingCommaAndResetsOnNoRowsOrAnError()
+        Dim file As String = Path.Combine(NewFolder(), "Swim01.mdb")
+        MakeMeet(file, "春季大会", "2024/05/03")
+        ExecuteSql(file, "CREATE TABLE 空 (A TEXT)")
+        Assert.True(OpenMdb(file))
+        Try
+            ReadMdb("大会設定", "1", "")
+            Assert.Equal({Nothing, "春季大会,会場,主催,2024/05/03,", Nothing}, dt1)
+            ReadMdb("大会設定", "2", " WHERE 大会名 = '春季大会'")
+            Assert.Equal("春季大会,会場,主催,2024/05/03,", dt2(1))
+
+            ReadMdb("空", "1", "")
+            Assert.Equal(New String() {Nothing, Nothing}, dt1)
+            ReadMdb("無い表", "2", "")
+            Assert.Equal(New String() {Nothing, Nothing}, dt2)
+        Finally
+            CloseMdb()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpenMdbFailsForAMissingFileAndCreatesNone()
+        Dim file As String = Path.Combine(NewFolder(), "Swim02.mdb")
+        Assert.False(OpenMdb(file))
+        Assert.False(IO.File.Exists(file))
+    End Sub
+
+    <Fact>
+    Public Sub GetTablesMdbLeavesOutSystemTables()
+        Dim file As String = Path.Combine(NewFolder(), "Swim01.mdb")
+        MakeMeet(file, "春季大会", "2024/05/03")
+        ExecuteSql(file, "CREATE TABLE MSysObjects (Name TEXT)")
+        GetTablesMDB(file)
+        Assert.Contains("大会設定", ac)
+        Assert.DoesNotContain("MSysObjects", ac)
+    End Sub
+
+End Class
