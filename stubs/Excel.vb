@@ -1,7 +1,6 @@
 ' Stand-in for Microsoft Excel, which XLSX.vb reaches through COM on Windows and which can't be had
 ' here. It declares only the members that XLSX.vb calls, and reads the workbook with ExcelDataReader.
 ' CreateObject("Excel.application") makes the Application class below through its ProgId.
-Imports System.Collections.Generic
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports ExcelDataReader
@@ -31,7 +30,9 @@ Namespace Microsoft.Office.Interop.Excel
                     Dim sheet As New Worksheet With {.Name = reader.Name}
                     While reader.Read()
                         Dim row(reader.FieldCount - 1) As Object
-                        reader.GetValues(row)
+                        For i As Integer = 0 To row.Length - 1
+                            row(i) = reader.GetValue(i)
+                        Next
                         sheet.Rows.Add(row)
                     End While
                     Sheets.List.Add(sheet)

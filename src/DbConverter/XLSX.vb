@@ -91,12 +91,12 @@ Public Module XLSX
 
 		'Book(ファイル)を閉じる
 		oXlsWorkbook.Close()
-		System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsWorkbook)
+		If System.Runtime.InteropServices.Marshal.IsComObject(oXlsWorkbook) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsWorkbook)
 		'アプリケーション(Excel.Application)終了
 		oXls.Quit()
 
 		'Excel.Applicationオブジェクトで使用していたメモリの開放
-		System.Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
+		If System.Runtime.InteropServices.Marshal.IsComObject(oXls) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
 
 		System.Windows.Forms.Application.DoEvents()
 
@@ -172,10 +172,10 @@ Public Module XLSX
 
 		Finally
 			'ハンドルを開放
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsRange)
+			If System.Runtime.InteropServices.Marshal.IsComObject(oXlsRange) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsRange)
 
 			'シートを閉じる(Worksheetオブジェクト)
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsSheet)
+			If System.Runtime.InteropServices.Marshal.IsComObject(oXlsSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsSheet)
 		End Try
 
 	End Function
@@ -256,10 +256,10 @@ Public Module XLSX
         Finally
 
             'ハンドルを開放
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsRange)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oXlsRange) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsRange)
 
             'シートを閉じる(Worksheetオブジェクト)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsSheet)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oXlsSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsSheet)
 
         End Try
 
