@@ -1,4 +1,3 @@
-Imports System.Collections.Generic
 Imports System.IO
 Imports System.Reflection
 Imports Mono.Data.Sqlite
@@ -49,18 +48,47 @@ Friend Module TestFiles
     End Function
 
     ''' <summary>
+    ''' Runs a conversion from the main form's own button, as a user does, answering its message
+    ''' boxes in turn; returns their texts.
+    ''' </summary>
+    Friend Function Convert(ByVal button As Func(Of DbConverter.DbConverter, Button), ByVal mdb As String, ByVal folder As String, ParamArray answers() As String) As List(Of String)
+        Using form As DbConverter.DbConverter = My.MyProject.Forms.DbConverter, answerer As New MessageBoxAnswerer(answers)
+            form.Show()
+            form.File53.Text = mdb
+            form.File60.Text = folder
+            button(form).PerformClick()
+            Return answerer.Messages
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Runs SQL with its values as parameters on an SQLite file, which the Jet stand-in reads as a
     ''' meet database; the file is made when it is missing.
     ''' </summary>
     Friend Sub ExecuteSql(ByVal file As String, ByVal sql As String, ParamArray values() As Object)
-        Using cn As New SqliteConnection("Data Source=" & file), command As New SqliteCommand(sql, cn)
-            cn.Open()
-            For Each value As Object In values
-                command.Parameters.Add(New SqliteParameter With {.Value = value})
-            Next
+        Using cn As New SqliteConnection("Data Source=" & file), command As SqliteCommand = NewCommand(cn, sql, values)
             command.ExecuteNonQuery()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The first row that the query finds, its values as text.
+    ''' </summary>
+    Friend Function QueryRow(ByVal file As String, ByVal sql As String, ParamArray values() As Object) As String()
+        Using cn As New SqliteConnection("Data Source=" & file), command As SqliteCommand = NewCommand(cn, sql, values), reader As SqliteDataReader = command.ExecuteReader()
+            reader.Read()
+            Return Enumerable.Range(0, reader.FieldCount).Select(Function(i) System.Convert.ToString(reader.GetValue(i))).ToArray()
+        End Using
+    End Function
+
+    Private Function NewCommand(ByVal cn As SqliteConnection, ByVal sql As String, ByVal values() As Object) As SqliteCommand
+        cn.Open()
+        Dim command As New SqliteCommand(sql, cn)
+        For Each value As Object In values
+            command.Parameters.Add(New SqliteParameter With {.Value = value})
+        Next
+        Return command
+    End Function
 
     ''' <summary>
     ''' A meet database holding only 大会設定, with one row.
