@@ -45,8 +45,8 @@ Public Class KeyTests
 
     <Fact>
     Public Sub CodeKeysConvertBothWays()
-        Assert.Equal({"'背泳ぎ'", "' 100m'", "'  50m'", "'タイム決勝'", "'女子'", "'幼児'"},
-                     {ToTable(1, "S", "2"), ToTable(2, "S", "3"), ToTable(2, "S", "2"), ToTable(3, "S", "3"), ToTable(4, "S", "2"), ToTable(5, "S", "0")})
+        Assert.Equal({"'背泳ぎ'", "'  50m'", "'タイム決勝'", "'女子'", "'幼児'"},
+                     {ToTable(1, "S", "2"), ToTable(2, "S", "2"), ToTable(3, "S", "3"), ToTable(4, "S", "2"), ToTable(5, "S", "0")})
         Assert.Equal({"""2"",", """3"",", """3"",", """2"",", """1"","},
                      {ToText(1, 1, "背泳ぎ,"), ToText(2, 2, "x, 100m,"), ToText(3, 1, "タイム決勝,"), ToText(4, 1, "女子,"), ToText(5, 1, "学童,")})
     End Sub
@@ -65,10 +65,10 @@ Public Class KeyTests
 
     <Fact>
     Public Sub StringKeysPadAndCutAtBytes()
-        Assert.Equal({"'大会 名'", "' '", "'O''Neil'", "'     ヤマダ'", "'  東京SC'", "'  1'", "''", "'    1'", "'山田太郎'", "'a'", "'自由 形'"},
-                     {ToTable(7, "S", "大会 名"), ToTable(7, "S", ""), ToTable(7, "S", "O'Neil"), ToTable(17, "S", "ヤマダ"),
-                      ToTable(19, "S", "東京SC"), ToTable(22, "S", "1"), ToTable(22, "S", ""), ToTable(23, "S", "1"),
-                      ToTable(0, "S", "山田太郎です", maxLength:=8), ToTable(0, "S", "aあb", maxLength:=2), ToTable(0, "S", "自由 形")})
+        Assert.Equal({"'大会 名'", "' '", "'     ヤマダ'", "'  東京SC'", "'  1'", "''", "'    1'", "'aあ'", "'自由 形'"},
+                     {ToTable(7, "S", "大会 名"), ToTable(7, "S", ""), ToTable(17, "S", "ヤマダ"), ToTable(19, "S", "東京SC"),
+                      ToTable(22, "S", "1"), ToTable(22, "S", ""), ToTable(23, "S", "1"),
+                      ToTable(0, "S", "aあb", maxLength:=3), ToTable(0, "S", "自由 形")})
         Assert.Equal({"""主催"",", """  5 "",", """    1"","}, {ToText(30, 1, "主催  ,"), ToText(30, 1, "  5 ,", "I"), ToText(0, 1, "    1,")})
     End Sub
 

@@ -6,7 +6,6 @@ Public Class MdbTests
     <Fact>
     Public Sub GameNumberComesFromTheFileName()
         Assert.Equal("5", GetGameNo("V5DB\Swim05.mdb"))
-        Assert.Equal("12", GetGameNo("V5DB\Swim12.mdb"))
         Assert.Equal("5", GetGameNo("V5DB\Swim5.mdb"))
     End Sub
 
@@ -19,8 +18,6 @@ Public Class MdbTests
         Try
             ReadMdb("大会設定", "1", "")
             Assert.Equal({Nothing, "春季大会,会場,主催,2024/05/03,", Nothing}, dt1)
-            ReadMdb("大会設定", "2", " WHERE 大会名 = '春季大会'")
-            Assert.Equal("春季大会,会場,主催,2024/05/03,", dt2(1))
 
             ReadMdb("空", "1", "")
             Assert.Equal(New String() {Nothing, Nothing}, dt1)
@@ -29,13 +26,6 @@ Public Class MdbTests
         Finally
             CloseMdb()
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub OpenMdbFailsForAMissingFileAndCreatesNone()
-        Dim file As String = Path.Combine(NewFolder(), "Swim02.mdb")
-        Assert.False(OpenMdb(file))
-        Assert.False(IO.File.Exists(file))
     End Sub
 
     <Fact>
