@@ -41,6 +41,8 @@ Public Class ConversionTests
                       Record("0", "4", "1", "1", "3", "13", "1", "0", "", "", "DS   DNS", "0", "0", "True", "0", "0")}, read("記録.txt"))
         Assert.Equal({Line(8, "4", "2", "1", "4", "20", "100", "    1", "1:59.00")}, read("リレー記録.txt"))
         Assert.Equal(Line(67, "4", "1", "1", "1", "4", "11", "", "   14.50", "   29.87"), read("ラップ.txt").First())
+        Dim lapHeader() As String = File.ReadLines(Path.Combine(folder, "4", "ラップ.txt"), ShiftJis).First().Split(","c)
+        Assert.Equal({"67", """予備""", """ラップ1""", """ラップ60"""}, {lapHeader.Length.ToString, lapHeader(6), lapHeader(7), lapHeader(66)})
         Assert.Equal(7, read("種目マスター.txt").Count())
     End Sub
 
