@@ -124,15 +124,14 @@ Namespace System.Data.OleDb
             End Get
         End Property
 
-        ''' <summary>
-        ''' Past the last row the reader lets go of the database, so that the connection can close.
-        ''' </summary>
         Public Function Read() As Boolean
-            If reader.Read() Then Return True
+            Return reader.Read()
+        End Function
+
+        Public Sub Close()
             reader.Dispose()
             command.Dispose()
-            Return False
-        End Function
+        End Sub
 
         Default Public ReadOnly Property Item(ByVal ordinal As Integer) As Object
             Get

@@ -57,6 +57,20 @@ Public Class ConversionTests
         Assert.Equal({Ver53To6, "MDBに接続できませんでした。MDBの状態等を確認してください。"}, Convert(Function(f) f.Btn53to6, garbage, folder, "OK", "OK"))
         Assert.Equal({Ver53To6}, Convert(Function(f) f.Btn53to6, garbage, folder, "Cancel"))
         Assert.Equal({garbage}, Directory.GetFiles(folder))
+
+        Dim definitions As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Specifications.xlsx")
+        Dim shipped() As Byte = File.ReadAllBytes(definitions)
+        Dim mdb As String = Path.Combine(folder, "Swim06.mdb")
+        Try
+            File.WriteAllText(definitions, "damaged")
+            Dim messages As List(Of String) = Convert(Function(f) f.Btn6to53, mdb, folder, "OK", "OK", "OK")
+            Assert.Equal(2, messages.Count)
+            Assert.EndsWith("Specifications.xlsxが開けません。インストール内容を確認してください。", messages(1))
+        Finally
+            File.WriteAllBytes(definitions, shipped)
+        End Try
+        Assert.True(DbConverter.OpenMdb(mdb))
+        DbConverter.CloseMdb()
     End Sub
 
     <Fact>

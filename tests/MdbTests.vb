@@ -10,7 +10,7 @@ Public Class MdbTests
     End Sub
 
     <Fact>
-    Public Sub ReadMdbKeepsRowsFromOneWithATrailingCommaAndResetsOnNoRowsOrAnError()
+    Public Sub ReadMdbKeepsRowsFromOneWithATrailingCommaAndResetsOnNoRowsOrAReportedError()
         Dim file As String = Path.Combine(NewFolder(), "Swim01.mdb")
         MakeMeet(file, "春季大会", "2024/05/03")
         ExecuteSql(file, "CREATE TABLE 空 (A TEXT)")
@@ -21,11 +21,26 @@ Public Class MdbTests
 
             ReadMdb("空", "1", "")
             Assert.Equal(New String() {Nothing, Nothing}, dt1)
-            ReadMdb("無い表", "2", "")
+            Using answerer As New MessageBoxAnswerer("OK")
+                ReadMdb("無い表", "2", "")
+                Assert.Equal({"無い表の読み込み時にエラーになりました。処理を中止する時はキャンセルを押してください"}, answerer.Messages)
+            End Using
             Assert.Equal(New String() {Nothing, Nothing}, dt2)
         Finally
             CloseMdb()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub CloseMdbClosesWhenNoCommandWasRunYet()
+        Dim file As String = Path.Combine(NewFolder(), "Swim01.mdb")
+        MakeMeet(file, "春季大会", "2024/05/03")
+        ' As just after start, before any command.
+        GetType(Mdb).GetField("command", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Assert.True(OpenMdb(file))
+        CloseMdb()
+        Assert.True(OpenMdb(file))
+        CloseMdb()
     End Sub
 
     <Fact>

@@ -87,21 +87,27 @@ Public Class DbConverter
 
         iRet = ExecuteCheck(pMode)
         If iRet = 1 Then
-            GetTableLists()
+            If GetTableLists() = 0 Then
+                CloseMdb()
+                Exit Sub
+            End If
             GameNo = GetGameNo(File53.Text)
             Pgb1.Minimum = 0
             Pgb1.Maximum = gExcelLists.Length - 1
             Pgb1.Value = 0
-            For I = 1 To gExcelLists.Length - 1
-                Pgb1.Value = I
-                PgbValue.Text = gExcelLists(I).sTextFileName
-                gCurrentTextFileName = gExcelLists(I).sTextFileName
-                If Len(Trim(gExcelLists(I).sTextFileName)) > 0 Then
-                    MakeVer60Files(pMode, gExcelLists(I).sTextFileName, gExcelLists(I).master, gExcelLists(I).CatchNo)
-                End If
-            Next
-            ExcelClose()
-            CloseMdb()
+            Try
+                For I = 1 To gExcelLists.Length - 1
+                    Pgb1.Value = I
+                    PgbValue.Text = gExcelLists(I).sTextFileName
+                    gCurrentTextFileName = gExcelLists(I).sTextFileName
+                    If Len(Trim(gExcelLists(I).sTextFileName)) > 0 Then
+                        MakeVer60Files(pMode, gExcelLists(I).sTextFileName, gExcelLists(I).master, gExcelLists(I).CatchNo)
+                    End If
+                Next
+            Finally
+                ExcelClose()
+                CloseMdb()
+            End Try
             If pMode = 1 Then
                 sMode = "Ver.5.3→Ver.6.0変換"
             Else
@@ -815,7 +821,11 @@ Public Class DbConverter
 
     End Function
 
-    Private Sub GetTableLists()
+    ''' <summary>
+    ''' Returns the number of text files listed, or 0 when the definitions can't be read; Excel is
+    ''' then closed again.
+    ''' </summary>
+    Private Function GetTableLists() As Integer
         Dim pFileName As String
         Dim RetCode As Integer
         Dim appPath As String = My.Application.Info.DirectoryPath
@@ -832,14 +842,18 @@ Public Class DbConverter
             If RetCode <> 0 Then
                 RetCode = ExcelOpenSheets("ファイル一覧表")
                 If RetCode <> 0 Then
-                    ExcelReadLists()
+                    RetCode = ExcelReadLists()
                 End If
+                If RetCode = 0 Then ExcelClose()
             End If
         Catch ex As Exception '##########FAILD openExcel ###############
-
+            MsgBox("EXCEL定義データ読み込みエラーがありました。定義ファイルを確認してください", , "エラー")
+            ExcelClose()
+            RetCode = 0
         End Try
+        GetTableLists = RetCode
 
-    End Sub
+    End Function
 
     Public Function GetCurrentErrorLines() As String
         GetCurrentErrorLines = "対象テキストファイル：" & gCurrentTextFileName & " 対象行：" & CStr(gCurrtneTextFileLines) & " MDB:" & sMdbTable(1)

@@ -40,9 +40,9 @@ Module Mdb
     ''' MDBファイルをClose
     ''' </summary>
     Public Sub CloseMdb()
-        ' Errors here are swallowed, including the case where no command was created yet.
+        ' Errors here are swallowed. When no command was created yet, there is none to dispose.
         Try
-            command.Dispose()
+            If command IsNot Nothing Then command.Dispose()
             cn.Close()
             cn.Dispose()
 
@@ -110,6 +110,7 @@ Module Mdb
                             dt3(cnt) = ca  '2012/02/29
                     End Select
                 End While
+                reader.Close()
             Else
                 ' With no rows, Length is 2 and slot 1 is Nothing, so callers cannot test Length
                 ' for emptiness.
@@ -123,7 +124,12 @@ Module Mdb
                 End Select
             End If
         Catch ex As Exception
-            ' Any error resets the chosen array the same way and is not reported.
+            ' Any error resets the chosen array the same way, after the same message as InsertMDB.
+            If MsgBox(pTableName & "の読み込み時にエラーになりました。処理を中止する時はキャンセルを押してください", MsgBoxStyle.OkCancel, "エラー") = MsgBoxResult.Cancel Then
+                ExcelClose()
+                CloseMdb()
+                End
+            End If
             Select Case pIndex
                 Case 1
                     ReDim dt1(1)
@@ -226,6 +232,8 @@ Module Mdb
                 End If
             Next
         Catch ex As Exception
+            ' The list from an earlier call is not kept.
+            ReDim ac(0)
         Finally
             If cn IsNot Nothing Then
                 cn.Close()

@@ -11,6 +11,10 @@ Public Class SelectEvent
     ''' Empty after Cancel.
     ''' </summary>
     Public gSelectEvent As String
+    ''' <summary>
+    ''' The file found for each listed meet number; Nothing for a slot without one.
+    ''' </summary>
+    Private eFiles As String()
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim fbd As New FolderBrowserDialog
@@ -53,6 +57,7 @@ Public Class SelectEvent
         ' Slots run 0 to 100, but only 1 to 99 are shown. A meet number above 100 raises
         ' IndexOutOfRangeException.
         ReDim eCode(100)
+        ReDim eFiles(100)
         ' Subfolders are searched too, and a later file with the same number replaces the earlier
         ' row.
         files = Directory.GetFiles(TxtMdbFolder.Text, "*.mdb", SearchOption.AllDirectories)
@@ -66,6 +71,7 @@ Public Class SelectEvent
             If Len(buf) > 0 Then
                 eNo = Int32.Parse(VBString.Left(buf, 2))
                 eCode(eNo) = buf
+                eFiles(eNo) = files(i - 1)
             End If
         Next
         For i = 1 To 99
@@ -100,14 +106,13 @@ Public Class SelectEvent
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim eCode As String = LstEvents.SelectedItem
-        ' Placeholder rows are still selectable and yield a path with no file behind it.
-        If Len(eCode) = 0 Then
+        ' A placeholder row, with no file behind it, counts as no choice.
+        If Len(eCode) = 0 OrElse Len(eFiles(LstEvents.SelectedIndex + 1)) = 0 Then
             MsgBox("大会が選択されていません。", MsgBoxStyle.OkOnly, "確認")
         Else
             eCode = Trim(VBString.Left(eCode, 2))
-            ' The path is rebuilt from the slot number in the chosen folder, not from the file
-            ' found. So "Swim5.mdb", or a file in a subfolder, maps to "Swim05.mdb" here.
-            gSelectEvent = TxtMdbFolder.Text & "\Swim" & eCode & ".mdb"
+            ' The path is that of the file found, such as "Swim5.mdb" or one in a subfolder.
+            gSelectEvent = eFiles(Int32.Parse(eCode))
             Me.Close()
         End If
     End Sub

@@ -57,7 +57,7 @@ namespace DbConverter
             Graphics _g = e.Graphics;
 
             // Draw a border around the bar.
-            _g.DrawRectangle(new Pen(_atc, 3), newcr);
+            using (var pen = new Pen(_atc, 3)) _g.DrawRectangle(pen, newcr);
 
             // Shrink the rectangle by a few pixels to keep clear of the border.
             newcr.Inflate(-3, -3);
@@ -112,9 +112,11 @@ namespace DbConverter
                         // Clipping to the filled width splits the caption: the part over the
                         // filled bar is redrawn in the active colour, the rest keeps the inactive
                         // colour drawn earlier.
-                        _g.Clip = new Region(new RectangleF(stringLocation.X, stringLocation.Y, intersectionWidth - stringLocation.X + 1, stringSize.Height));
+                        using (var clip = new Region(new RectangleF(stringLocation.X, stringLocation.Y, intersectionWidth - stringLocation.X + 1, stringSize.Height)))
+                            _g.Clip = clip;
                         _g.DrawString(text, f, _atc, stringLocation.X, stringLocation.Y);
                         _g.Clip = oldClip;
+                        oldClip.Dispose();
                     }
                 }
             } // using

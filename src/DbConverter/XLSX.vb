@@ -55,6 +55,11 @@ Public Module XLSX
 			oXls = CreateObject("Excel.application")
 			oXlsWorkbook = oXls.Workbooks.Open(pFileName)
 		Catch ex As Exception
+			'Excelが起動していれば終了する
+			If oXls IsNot Nothing Then
+				oXls.Quit()
+				If System.Runtime.InteropServices.Marshal.IsComObject(oXls) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
+			End If
 			MsgBox(pFileName & "が開けません。インストール内容を確認してください。", , "エラー")
 			ExcelOpenExcel = 0
 			Exit Function
