@@ -352,7 +352,7 @@ namespace PoliteMangadexDL
 			{
 				using (var command = new SQLiteCommand("PRAGMA table_info('" + tableName.Replace("'", "''") + "')", _conn))
 				{
-					var reader = command.ExecuteReader();
+					using (var reader = command.ExecuteReader())
 					while (reader.Read())
 					{
 						// Column 1 of table_info is the column name and column 2 is the declared
@@ -404,7 +404,7 @@ namespace PoliteMangadexDL
 			{
 				command.Parameters.AddWithValue("@key", key);
 				rv = defValue;
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				if (reader.HasRows)
 				{
 					reader.Read();
@@ -445,7 +445,7 @@ namespace PoliteMangadexDL
 			using (var command = new SQLiteCommand($"SELECT name, ignore FROM tgroup WHERE id=@id", _conn))
 			{
 				command.Parameters.AddWithValue("@id", id);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				if (reader.HasRows)
 				{
 					reader.Read();
@@ -481,7 +481,7 @@ namespace PoliteMangadexDL
 			List<Group> rv = new List<Group>();
 			using (SQLiteCommand command = new SQLiteCommand($"SELECT id, ignore, name FROM tgroup", _conn))
 			{
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				while (reader.Read())
 				{
 					// Ids can come back as integers when they were stored as numbers. They are
@@ -531,7 +531,7 @@ namespace PoliteMangadexDL
 			using (var command = new SQLiteCommand($"SELECT name, favorite FROM author WHERE id=@id", _conn))
 			{
 				command.Parameters.AddWithValue("@id", id);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				if (reader.HasRows)
 				{
 					reader.Read();
@@ -583,7 +583,7 @@ namespace PoliteMangadexDL
 			List<Author> rv = new List<Author>();
 			using (SQLiteCommand command = new SQLiteCommand($"SELECT id, name, favorite FROM author", _conn))
 			{
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				while (reader.Read())
 				{
 					string id = reader[0] is long ? ((long)reader[0]).ToString() : (string)reader[0];
@@ -610,7 +610,7 @@ namespace PoliteMangadexDL
 		{
 			using (var command = new SQLiteCommand(
 				"UPDATE series SET name=@name, lastUpdate=@lastUpdate, favorite=@favorite, forceName=@forceName, author=@author, artist=@artist, imageName=@imageName, fixedImage=@fixedImage, priority=@priority, h=@h WHERE id=@id; " +
-				"INSERT INTO series ( id, name, lastUpdate, favorite, forceName, author, artist, imageName, priority, h ) SELECT @id, @name, @lastUpdate, @favorite, @forceName, @author, @artist, @imageName, @priority, @h " +
+				"INSERT INTO series ( id, name, lastUpdate, favorite, forceName, author, artist, imageName, fixedImage, priority, h ) SELECT @id, @name, @lastUpdate, @favorite, @forceName, @author, @artist, @imageName, @fixedImage, @priority, @h " +
 				"WHERE ( SELECT changes() = 0 )", _conn))
 			{
 				command.Parameters.AddWithValue("@id", series.id);
@@ -655,7 +655,7 @@ namespace PoliteMangadexDL
 				id   = reader[0] is long ? ((long)reader[0]).ToString() : (string)reader[0],
 				name = reader[1] == DBNull.Value ? "???" : (string)reader[1],
 				lastUpdate = reader[2] == DBNull.Value ? Global.NoTime : DateTimeParse((string)reader[2]),
-				favorite = reader[1] == DBNull.Value ? true : (bool)reader[3],
+				favorite = reader[3] == DBNull.Value ? true : (bool)reader[3],
 				forceName = reader[4] == DBNull.Value ? null : (string)reader[4],
 				authors = reader[5] == DBNull.Value ? new List<string> {} : ((string)reader[5]).Split(Global.commaChar, StringSplitOptions.RemoveEmptyEntries).ToList(),
 				artists = reader[6] == DBNull.Value ? new List<string> {} : ((string)reader[6]).Split(Global.commaChar, StringSplitOptions.RemoveEmptyEntries).ToList(),
@@ -675,7 +675,7 @@ namespace PoliteMangadexDL
 				"SELECT id, name, lastUpdate, favorite, forceName, author, artist, imageName, priority, h, fixedImage FROM series WHERE id=@id", _conn))
 			{
 				command.Parameters.AddWithValue("@id", id);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				if (reader.HasRows)
 				{
 					reader.Read();
@@ -697,7 +697,7 @@ namespace PoliteMangadexDL
 				"SELECT id, name, lastUpdate, favorite, forceName, author, artist, imageName, priority, h, fixedImage FROM series WHERE name=@name COLLATE NOCASE", _conn))
 			{
 				command.Parameters.AddWithValue("@name", name);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				if (reader.HasRows)
 				{
 					reader.Read();
@@ -805,7 +805,7 @@ namespace PoliteMangadexDL
 			using (var command = new SQLiteCommand("SELECT series, title, volume, chapter, tgroup, language, got, time FROM chapter WHERE id=@id", _conn))
 			{
 				command.Parameters.AddWithValue("@id", id);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				if (reader.HasRows)
 				{
 					reader.Read();
@@ -834,7 +834,7 @@ namespace PoliteMangadexDL
 			using (SQLiteCommand command = new SQLiteCommand("SELECT id, title, volume, chapter, tgroup, language, got, time FROM chapter WHERE series=@series", _conn))
 			{
 				command.Parameters.AddWithValue("@series", seriesId);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				while (reader.Read())
 				{
 					string id = reader[0] is long ? ((long)reader[0]).ToString() : (string)reader[0];
@@ -878,7 +878,7 @@ namespace PoliteMangadexDL
 			List<string> rv = new List<string>();
 			using (SQLiteCommand command = new SQLiteCommand("SELECT DISTINCT theme FROM theme", _conn))
 			{
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				while (reader.Read())
 					rv.Add((string)reader[0]);
 			}
@@ -891,7 +891,7 @@ namespace PoliteMangadexDL
 			using (SQLiteCommand command = new SQLiteCommand("SELECT item, which, colType, color FROM theme WHERE theme=@name", _conn))
 			{
 				command.Parameters.AddWithValue("@name", name);
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				while (reader.Read())
 				{
 					rv.Add( new ThemeItem { item = (string)reader[0], fgbg = (string)reader[1], colType = (string)reader[2], color = (string)reader[3] });
@@ -966,7 +966,7 @@ namespace PoliteMangadexDL
 			List<(string id, eFetchType type)> rv = new List<(string, eFetchType)>();
 			using (SQLiteCommand command = new SQLiteCommand("SELECT id, type FROM fetch", _conn))
 			{
-				var reader = command.ExecuteReader();
+				using (var reader = command.ExecuteReader())
 				while (reader.Read())
 				{
 					// Type values are stored as INTEGER and come back as long. They are unboxed
