@@ -25,7 +25,7 @@ Public Class DbConverter
     Const QT As String = Chr(&H22)
 
     Public gCurrentTextFileName As String
-    Public gCurrtneTextFileLines As Integer
+    Public gCurrentTextFileLine As Integer
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         Dim ofd As New OpenFileDialog
@@ -231,7 +231,7 @@ Public Class DbConverter
         End If
 
         For I = 1 To sw.Length - 1
-            gCurrtneTextFileLines = I
+            gCurrentTextFileLine = I
             If pCatchNo = 13 Then
                 '<<< LapData >>>
                 sSql = CreateUpdateSql(I)
@@ -551,7 +551,7 @@ Public Class DbConverter
 
         sw(0) = GetTextHeader(pTextFileName)
         For I = 1 To Mdb.dt1.Length - 2
-            gCurrtneTextFileLines = I
+            gCurrentTextFileLine = I
             Str = ""
             sOPFlg = "0"
             For js = 1 To gExcelDesignData.Length - 1
@@ -856,7 +856,7 @@ Public Class DbConverter
     End Function
 
     Public Function GetCurrentErrorLines() As String
-        GetCurrentErrorLines = "対象テキストファイル：" & gCurrentTextFileName & " 対象行：" & CStr(gCurrtneTextFileLines) & " MDB:" & sMdbTable(1)
+        GetCurrentErrorLines = "対象テキストファイル：" & gCurrentTextFileName & " 対象行：" & CStr(gCurrentTextFileLine) & " MDB:" & sMdbTable(1)
     End Function
 
 
