@@ -145,10 +145,10 @@ Public Class DbConverter
                 Dim appPath As String = My.Application.Info.DirectoryPath
 
                 If OpenMdb(File53.Text) = False Then
-                    File.Copy(appPath & "\SwimVer5.xxx", File53.Text)
+                    File.Copy(appPath & MDB_TEMPLATE, File53.Text)
                 Else
                     CloseMdb()
-                    File.Copy(appPath & "\SwimVer5.xxx", File53.Text, True)
+                    File.Copy(appPath & MDB_TEMPLATE, File53.Text, True)
                 End If
                 OpenMdb(File53.Text)
                 ExecuteCheck = 1
@@ -830,7 +830,7 @@ Public Class DbConverter
         Dim RetCode As Integer
         Dim appPath As String = My.Application.Info.DirectoryPath
 
-        pFileName = appPath & "\Specifications.xlsx"
+        pFileName = appPath & EXCEL_FILENAME
         If File.Exists(pFileName) = False Then
             MsgBox("変換用定義ファイル「\Specifications.xlsx」がプログラムのあるフォルダに見つかりません。", vbOKOnly, "エラー")
             Me.Close()
@@ -840,7 +840,7 @@ Public Class DbConverter
         Try
             RetCode = ExcelOpenExcel(pFileName)
             If RetCode <> 0 Then
-                RetCode = ExcelOpenSheets("ファイル一覧表")
+                RetCode = ExcelOpenSheets(EXCEL_FILELIST)
                 If RetCode <> 0 Then
                     RetCode = ExcelReadLists()
                 End If
