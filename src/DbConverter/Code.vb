@@ -32,8 +32,7 @@ Module Code
     Public Function CodeToText_Event(ByVal pData As Int32) As String
 
         ' Code 0 or any code beyond the array throws IndexOutOfRangeException.
-        Dim Ans As String = Code_Event(pData - 1)
-        Return Ans
+        Return Code_Event(pData - 1)
 
     End Function
     Public Function TextToCode_Dist(ByVal pData As String) As Int32
@@ -52,8 +51,7 @@ Module Code
     End Function
     Public Function CodeToText_Dist(ByVal pData As Int32) As String
 
-        Dim Ans As String = Code_Dist(pData - 1)
-        Return Ans
+        Return Code_Dist(pData - 1)
 
     End Function
     Public Function TextToCode_Heat(ByVal pData As String) As Int32
@@ -72,8 +70,7 @@ Module Code
     End Function
     Public Function CodeToText_Heat(ByVal pData As Int32) As String
 
-        Dim Ans As String = Code_Heat(pData - 1)
-        Return Ans
+        Return Code_Heat(pData - 1)
 
     End Function
     Public Function TextToCode_Sex(ByVal pData As String) As Int32
@@ -92,8 +89,7 @@ Module Code
     End Function
     Public Function CodeToText_Sex(ByVal pData As Int32) As String
 
-        Dim Ans As String = Code_Sex(pData - 1)
-        Return Ans
+        Return Code_Sex(pData - 1)
 
     End Function
     Public Function TextToCode_School(ByVal pData As String) As Int32
@@ -119,8 +115,7 @@ Module Code
     End Function
     Public Function CodeToText_School(ByVal pData As Int32) As String
 
-        Dim Ans As String = Code_School(pData)
-        Return Ans
+        Return Code_School(pData)
 
     End Function
 

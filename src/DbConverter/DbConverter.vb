@@ -82,7 +82,6 @@ Public Class DbConverter
     Private Sub GoConvert(pMode As Integer)
         Dim I As Integer
         Dim iRet As Integer
-        Dim sMsg As String
         Dim sMode As String
 
         iRet = ExecuteCheck(pMode)
@@ -130,11 +129,9 @@ Public Class DbConverter
             MsgBox("Ver.6.0のテキストファイルのフォルダを指定してください。", vbOKOnly, "エラー")
         Else
             If pMode = 1 Then
-                If pMode = 1 Then
-                    If File.Exists(File53.Text) = False Then
-                        MsgBox("読み込み対象の大会データ（MDB)がありません。", vbOKOnly, "エラー")
-                        Exit Function
-                    End If
+                If File.Exists(File53.Text) = False Then
+                    MsgBox("読み込み対象の大会データ（MDB)がありません。", vbOKOnly, "エラー")
+                    Exit Function
                 End If
                 If OpenMdb(File53.Text) = False Then
                     MsgBox("MDBに接続できませんでした。MDBの状態等を確認してください。", vbOKOnly, "エラー")
@@ -202,7 +199,6 @@ Public Class DbConverter
         Dim sSql As String
         Dim I As Integer
         Dim RetCode As Integer
-        Dim CallTextFile() As String
         Dim log As String
         Dim strSql As String
         Dim chEvent() As Char
@@ -223,7 +219,7 @@ Public Class DbConverter
             ReDim sEvtDspNo(sw.Length - 1)
             For I = 1 To sw.Length - 1
                 log = sw(I)
-                chEvent = "" & CM & ""
+                chEvent = CM
                 CallEvent = log.Split(chEvent)
                 sEvtNo(I) = Trim(CallEvent(1).Replace(QT, " "))
                 sEvtDspNo(I) = Trim(CallEvent(2).Replace(QT, " "))
@@ -696,7 +692,7 @@ Public Class DbConverter
         Try
             Dim enc As System.Text.Encoding =
             System.Text.Encoding.GetEncoding("shift_jis")
-            Dim di As DirectoryInfo = Directory.CreateDirectory(File60.Text & "\" & GameNo)
+            Directory.CreateDirectory(File60.Text & "\" & GameNo)
 
             Dim sfilename As String = File60.Text & "\" & GameNo & "\" & pFileName
             System.IO.File.WriteAllLines(sfilename, sw, enc)
@@ -727,9 +723,8 @@ Public Class DbConverter
         Dim Y As Integer = 0
         Dim Z As Integer = 0
 
-        Dim TextLine As String = pDt
         Dim chText() As Char = ",".ToCharArray
-        sData = TextLine.Split(chText)
+        sData = pDt.Split(chText)
 
         If pMdb > 0 Then
             U = ""

@@ -67,7 +67,6 @@ Module Mdb
         ' is appended right after the table name, so it must start with a space.
         Dim cama As Integer
         Dim i As Integer
-        Dim cr As String
         Dim ca As String
 
         Dim cnt As Integer
@@ -86,8 +85,7 @@ Module Mdb
                     Case 3
                         ReDim dt3(cnt + 1)
                 End Select
-                cr = "SELECT * FROM " & pTableName & pWhere
-                command.CommandText = cr
+                command.CommandText = "SELECT * FROM " & pTableName & pWhere
                 reader = command.ExecuteReader
                 cama = reader.FieldCount   '2012/02/29
 

@@ -91,12 +91,12 @@ Public Class SelectEvent
             ' An empty table leaves dt1(1) as Nothing, so Split throws and the Catch leaves "".
             If dt1.Length > 0 Then
                 '大会NO・大会名取得
-                eCode = GetGameNo(pFilename).ToString()
+                eCode = GetGameNo(pFilename)
                 listArr = dt1(1).Split(",")
-                Name = listArr(0).ToString()
-                Dat = listArr(3).ToString()
+                Name = listArr(0)
+                Dat = listArr(3)
                 ' A row is 2 + 1 + 26 + 11 = 40 characters, and meet number "5" becomes "05".
-                GetMdbData = VBString.Right("0" & eCode.ToString, 2) & " " & VBString.FixStringWide(Name, 26) & VBString.FixString(Dat, 11)
+                GetMdbData = VBString.Right("0" & eCode, 2) & " " & VBString.FixStringWide(Name, 26) & VBString.FixString(Dat, 11)
             End If
             CloseMdb()
         Catch ex As Exception

@@ -191,7 +191,7 @@ Public Module XLSX
 		'     機能 : 「設計書」をよみこみ設計書レイアウト (gExcelDesignData) を作成
 		'     返り値 : gExcelDesignDataの要素数 0:エラー 
 		' ************************************************************************************
-        Dim j, k, max As Integer
+        Dim j, max As Integer
         Dim pStr As String
 
         ' CountRows starts at row 2, so column 1 must be filled from row 2 on. If rows 4 to 10
