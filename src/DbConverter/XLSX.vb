@@ -58,7 +58,7 @@ Public Module XLSX
 			'Excelが起動していれば終了する
 			If oXls IsNot Nothing Then
 				oXls.Quit()
-				If System.Runtime.InteropServices.Marshal.IsComObject(oXls) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
+				ReleaseExcelObject(oXls)
 			End If
 			MsgBox(pFileName & "が開けません。インストール内容を確認してください。", , "エラー")
 			ExcelOpenExcel = 0
@@ -96,12 +96,12 @@ Public Module XLSX
 
 		'Book(ファイル)を閉じる
 		oXlsWorkbook.Close()
-		If System.Runtime.InteropServices.Marshal.IsComObject(oXlsWorkbook) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsWorkbook)
+		ReleaseExcelObject(oXlsWorkbook)
 		'アプリケーション(Excel.Application)終了
 		oXls.Quit()
 
 		'Excel.Applicationオブジェクトで使用していたメモリの開放
-		If System.Runtime.InteropServices.Marshal.IsComObject(oXls) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
+		ReleaseExcelObject(oXls)
 
 		System.Windows.Forms.Application.DoEvents()
 
@@ -177,10 +177,10 @@ Public Module XLSX
 
 		Finally
 			'ハンドルを開放
-			If System.Runtime.InteropServices.Marshal.IsComObject(oXlsRange) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsRange)
+			ReleaseExcelObject(oXlsRange)
 
 			'シートを閉じる(Worksheetオブジェクト)
-			If System.Runtime.InteropServices.Marshal.IsComObject(oXlsSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsSheet)
+			ReleaseExcelObject(oXlsSheet)
 		End Try
 
 	End Function
@@ -261,10 +261,10 @@ Public Module XLSX
         Finally
 
             'ハンドルを開放
-            If System.Runtime.InteropServices.Marshal.IsComObject(oXlsRange) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsRange)
+            ReleaseExcelObject(oXlsRange)
 
             'シートを閉じる(Worksheetオブジェクト)
-            If System.Runtime.InteropServices.Marshal.IsComObject(oXlsSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oXlsSheet)
+            ReleaseExcelObject(oXlsSheet)
 
         End Try
 
@@ -293,6 +293,14 @@ Public Module XLSX
         Catch ex As Exception
         End Try
     End Function
+
+	''' <summary>
+	''' Releases a COM object of Excel's; an object that is no COM object, such as the stand-in's, has
+	''' nothing to release.
+	''' </summary>
+	Private Sub ReleaseExcelObject(ByVal pObject As Object)
+		If System.Runtime.InteropServices.Marshal.IsComObject(pObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pObject)
+	End Sub
 
 	Private Function getSheetIndex(ByVal sheetName As String, ByVal shs As Excel.Sheets) As Integer
 		' ************************************************************************************
