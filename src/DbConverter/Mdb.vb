@@ -122,12 +122,8 @@ Module Mdb
                 End Select
             End If
         Catch ex As Exception
-            ' Any error resets the chosen array the same way, after the same message as InsertMDB.
-            If MsgBox(pTableName & "の読み込み時にエラーになりました。処理を中止する時はキャンセルを押してください", MsgBoxStyle.OkCancel, "エラー") = MsgBoxResult.Cancel Then
-                ExcelClose()
-                CloseMdb()
-                End
-            End If
+            ' Any error resets the chosen array the same way, after the same question as InsertMDB.
+            ConfirmGoingOn(pTableName & "の読み込み時にエラーになりました。")
             Select Case pIndex
                 Case 1
                     ReDim dt1(1)
@@ -151,13 +147,7 @@ Module Mdb
             command.CommandText = pSql
             ret = command.ExecuteNonQuery
         Catch ex As Exception
-            If MsgBox(DbConverter.GetCurrentErrorLines & "]実行時にエラーになりました。処理を中止する時はキャンセルを押してください", MsgBoxStyle.OkCancel, "エラー") = MsgBoxResult.Cancel Then
-                ' Cancel ends the program with End, which runs no further cleanup, so Excel and
-                ' the database are closed first.
-                ExcelClose()
-                CloseMdb()
-                End
-            End If
+            ConfirmGoingOn(DbConverter.GetCurrentErrorLines & "]実行時にエラーになりました。")
         End Try
         Return ret
     End Function
@@ -173,11 +163,7 @@ Module Mdb
             command.CommandText = pSql
             ret = command.ExecuteNonQuery
         Catch ex As Exception
-            If MsgBox(DbConverter.GetCurrentErrorLines & "]実行時にエラーになりました。処理を中止する時はキャンセルを押してください", MsgBoxStyle.OkCancel, "エラー") = MsgBoxResult.Cancel Then
-                ExcelClose()
-                CloseMdb()
-                End
-            End If
+            ConfirmGoingOn(DbConverter.GetCurrentErrorLines & "]実行時にエラーになりました。")
         End Try
         Return ret
     End Function
@@ -193,14 +179,23 @@ Module Mdb
             command.CommandText = pSql
             ret = command.ExecuteNonQuery
         Catch ex As Exception
-            If MsgBox(DbConverter.GetCurrentErrorLines & "]実行時にエラーになりました。処理を中止する時はキャンセルを押してください", MsgBoxStyle.OkCancel, "エラー") = MsgBoxResult.Cancel Then
-                ExcelClose()
-                CloseMdb()
-                End
-            End If
+            ConfirmGoingOn(DbConverter.GetCurrentErrorLines & "]実行時にエラーになりました。")
         End Try
         Return ret
     End Function
+
+    ''' <summary>
+    ''' Shows a statement's error with OK and Cancel: OK goes on, Cancel ends the program.
+    ''' </summary>
+    Private Sub ConfirmGoingOn(ByVal pMessage As String)
+        If MsgBox(pMessage & "処理を中止する時はキャンセルを押してください", MsgBoxStyle.OkCancel, "エラー") = MsgBoxResult.Cancel Then
+            ' Cancel ends the program with End, which runs no further cleanup, so Excel and
+            ' the database are closed first.
+            ExcelClose()
+            CloseMdb()
+            End
+        End If
+    End Sub
 
 #End Region
 
